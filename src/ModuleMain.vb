@@ -9,6 +9,7 @@ Imports System.Xml
 
 Module ModuleMain
 
+    Public Delegate Sub MethodHandler()
     Public Enum WhichDownloads
         dlApp
         dlPack
