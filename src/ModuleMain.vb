@@ -49,7 +49,7 @@ Module ModuleMain
     Public ReadOnly applicationPath As String = IO.Path.GetDirectoryName(Application.ExecutablePath)
     Public ReadOnly applicationExeName As String = IO.Path.GetFileName(Application.ExecutablePath)
     Public ReadOnly packagePath As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\UploaderDW"
-    Public Const hostAddress As String = "https://updates.example/srv/raw/main"
+    Public ReadOnly hostAddress As String = If(Configuration.ConfigurationManager.AppSettings("hostAddress"), "https://updates.example/srv/raw/main")
     Public Const confFile As String = "dpx_data.xml"
     Public Const versionDate As String = "2022-05-10"
     Private Const versionApp As Integer = 1
@@ -252,7 +252,7 @@ Module ModuleMain
 
             wc.CachePolicy = New System.Net.Cache.RequestCachePolicy(System.Net.Cache.RequestCacheLevel.NoCacheNoStore)
             Try
-                result = Await wc.DownloadStringTaskAsync($"{url}/?h1")
+                result = Await wc.DownloadStringTaskAsync($"{url}?h1")
             Catch
             End Try
 
