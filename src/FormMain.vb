@@ -174,7 +174,7 @@ Public Class FormMain
                 End If
             Case 1
                 usrMsg = "Operation ended."
-            Case -1
+            Case -1, 137
                 If Not operateError Then
                     usrMsg = IIf(whichOperate = WhichOperations.opErase, "Erase", "Write")
                     usrMsg &= " cancelled."
@@ -351,7 +351,7 @@ Public Class FormMain
 
     Private Sub LinkDownload_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
         If Not e.Button = MouseButtons.Left Then Return
-        If whichProc = WhichProcs.prEsp Then
+        If whichProc = WhichProcs.prEsp AndAlso ProcOpration IsNot Nothing Then
             ProcOpration.Kill()
             Return
         End If
