@@ -332,6 +332,14 @@ Public Class FormMain
         End Try
         Try : IO.File.Delete(IO.Path.Combine(usrPath, downloadedFullFile)) : Catch : End Try
         If extractError Then
+            If whichDl = WhichDownloads.dlApp AndAlso IO.File.Exists(IO.Path.Combine(usrPath, applicationExeName) & "_") Then
+                Try
+                    IO.File.Delete(IO.Path.Combine(usrPath, applicationExeName))
+                    My.Computer.FileSystem.RenameFile(IO.Path.Combine(usrPath, applicationExeName) & "_", applicationExeName)
+                    IO.File.SetAttributes(IO.Path.Combine(usrPath, applicationExeName), IO.File.GetAttributes(IO.Path.Combine(usrPath, applicationExeName)) And Not IO.FileAttributes.Hidden)
+                Catch
+                End Try
+            End If
             Toast("Unpaking error", Color.DarkRed, , 15)
         ElseIf whichDl = WhichDownloads.dlPack Then
             SetDefaultColors()
