@@ -151,6 +151,7 @@ Public Class FormMain
     End Sub
 
     Private Sub Proceso_Exited(sender As Object, e As EventArgs)
+        If ProcOpration.ExitCode <> -1 AndAlso ProcOpration.ExitCode <> 137 Then ProcOpration.WaitForExit()
         EspFinished()
     End Sub
 

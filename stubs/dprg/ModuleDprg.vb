@@ -44,14 +44,13 @@ Module ModuleDprg
             Dim blocks = Math.Max(1, (data.Length + blockSize - 1) \ blockSize)
             For b = 0 To blocks - 1
                 Console.WriteLine("Writing at 0x{0:x8}... ({1} %)", w.Key + b * blockSize, (b + 1) * 100 \ blocks)
-                Threading.Thread.Sleep(100)
+                Threading.Thread.Sleep(10)
             Next
             Array.Copy(data, 0, flash, w.Key, data.Length)
             Console.WriteLine("Wrote {0} bytes at 0x{1:x8}", data.Length, w.Key)
         Next
         IO.File.WriteAllBytes(image, flash)
         Console.WriteLine("Hard resetting via RTS pin...")
-        Threading.Thread.Sleep(300)
         Return 0
     End Function
 
