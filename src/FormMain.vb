@@ -297,8 +297,10 @@ Public Class FormMain
     End Sub
 
     Private Sub LinkDownload_TextChanged(sender As Object, e As EventArgs)
-        Dim usrLenght As SizeF = LinkDownload.CreateGraphics.MeasureString(LinkDownload.Text, LinkDownload.Font)
-        LinkDownload.Left = PictureClear.Left - usrLenght.Width
+        Using usrGraphics As Graphics = LinkDownload.CreateGraphics
+            Dim usrLenght As SizeF = usrGraphics.MeasureString(LinkDownload.Text, LinkDownload.Font)
+            LinkDownload.Left = PictureClear.Left - usrLenght.Width
+        End Using
     End Sub
 
     Private Sub Downloader_DownloadFileCompleted(sender As Object, e As System.ComponentModel.AsyncCompletedEventArgs) Handles Downloader.DownloadFileCompleted

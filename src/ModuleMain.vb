@@ -126,7 +126,7 @@ Module ModuleMain
     Public Sub RestarApp()
 
         FormMain.Close()
-        Task.Delay(100)
+        Task.Delay(100).Wait()
         Process.Start(IO.Path.Combine(applicationPath, applicationExeName))
 
     End Sub
