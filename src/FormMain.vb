@@ -1,7 +1,7 @@
 Public Class FormMain
 
     Friend WithEvents Downloader As New Net.WebClient
-    Dim ProcOpration As Process = Nothing
+    Dim ProcOperation As Process = Nothing
     Dim operateDone As Boolean = False
     Dim operateError As Boolean = False
     Dim startProgress As Boolean = False
@@ -106,14 +106,14 @@ Public Class FormMain
         whichProc = WhichProcs.prEsp
         EnableControls(False)
         Toast("Starting...", Color.Black, "Cancel", 15)
-        ProcOpration = New Process
-        AddHandler ProcOpration.OutputDataReceived, AddressOf Proceso_OutputDataReceived
-        AddHandler ProcOpration.ErrorDataReceived, AddressOf Proceso_ErrorDataReceived
-        ProcOpration.EnableRaisingEvents = True
-        AddHandler ProcOpration.Exited, AddressOf Proceso_Exited
-        Dim Proceso As New ProcessStartInfo With {.FileName = IO.Path.Combine(packagePath, "dprg.exe")}
+        ProcOperation = New Process
+        AddHandler ProcOperation.OutputDataReceived, AddressOf ProcOperation_OutputDataReceived
+        AddHandler ProcOperation.ErrorDataReceived, AddressOf ProcOperation_ErrorDataReceived
+        ProcOperation.EnableRaisingEvents = True
+        AddHandler ProcOperation.Exited, AddressOf ProcOperation_Exited
+        Dim startInfo As New ProcessStartInfo With {.FileName = IO.Path.Combine(packagePath, "dprg.exe")}
         If whichOperate = WhichOperations.opErase Then
-            Proceso.Arguments = String.Format("--port {0} erase_flash", ComboPorts.Text)
+            startInfo.Arguments = String.Format("--port {0} erase_flash", ComboPorts.Text)
         Else
             Dim sloder1 As String
             Dim sloder2 As String
@@ -130,39 +130,39 @@ Public Class FormMain
                 sloder3 = "vb3"
                 sloder4 = "vb4"
             End If
-            Proceso.Arguments = String.Format("--chip esp32 --port {0} --baud 921600 --before default_reset --after hard_reset write_flash -z --flash_mode dio --flash_freq 80m --flash_size detect 0xe000 {1}.epg 0x1000 {2}.epg 0x10000 {3}.epg 0x8000 {4}.epg", ComboPorts.Text, sloder1, sloder2, sloder3, sloder4)
+            startInfo.Arguments = String.Format("--chip esp32 --port {0} --baud 921600 --before default_reset --after hard_reset write_flash -z --flash_mode dio --flash_freq 80m --flash_size detect 0xe000 {1}.epg 0x1000 {2}.epg 0x10000 {3}.epg 0x8000 {4}.epg", ComboPorts.Text, sloder1, sloder2, sloder3, sloder4)
         End If
-        With Proceso
+        With startInfo
             .RedirectStandardOutput = True
             .RedirectStandardError = True
             .CreateNoWindow = True
             .WorkingDirectory = packagePath
             .UseShellExecute = False
         End With
-        ProcOpration.StartInfo = Proceso
+        ProcOperation.StartInfo = startInfo
         Try
-            ProcOpration.Start()
+            ProcOperation.Start()
         Catch ex As Exception
             EspFinished()
             Return
         End Try
-        ProcOpration.BeginOutputReadLine()
-        ProcOpration.BeginErrorReadLine()
+        ProcOperation.BeginOutputReadLine()
+        ProcOperation.BeginErrorReadLine()
     End Sub
 
-    Private Sub Proceso_Exited(sender As Object, e As EventArgs)
-        If ProcOpration.ExitCode <> -1 AndAlso ProcOpration.ExitCode <> 137 Then ProcOpration.WaitForExit()
+    Private Sub ProcOperation_Exited(sender As Object, e As EventArgs)
+        If ProcOperation.ExitCode <> -1 AndAlso ProcOperation.ExitCode <> 137 Then ProcOperation.WaitForExit()
         EspFinished()
     End Sub
 
     Private Sub EspFinished()
-        RemoveHandler ProcOpration.OutputDataReceived, AddressOf Proceso_OutputDataReceived
-        RemoveHandler ProcOpration.ErrorDataReceived, AddressOf Proceso_ErrorDataReceived
+        RemoveHandler ProcOperation.OutputDataReceived, AddressOf ProcOperation_OutputDataReceived
+        RemoveHandler ProcOperation.ErrorDataReceived, AddressOf ProcOperation_ErrorDataReceived
         Dim usrMsg As String = Nothing
         Dim usrColor As Color
         Dim exCode As Integer = 99
         Try
-            exCode = ProcOpration.ExitCode
+            exCode = ProcOperation.ExitCode
         Catch
         End Try
         usrColor = Color.DarkRed
@@ -198,8 +198,8 @@ Public Class FormMain
                                      Toast(usrMsg, usrColor, , 15)
                                      EnableControls(True)
                                  End Sub))
-        ProcOpration.Close()
-        ProcOpration = Nothing
+        ProcOperation.Close()
+        ProcOperation = Nothing
         Try
             For Each cProcess In Process.GetProcessesByName("dprg")
                 cProcess.Kill()
@@ -208,7 +208,7 @@ Public Class FormMain
         End Try
     End Sub
 
-    Private Sub Proceso_OutputDataReceived(sender As Object, e As DataReceivedEventArgs)
+    Private Sub ProcOperation_OutputDataReceived(sender As Object, e As DataReceivedEventArgs)
         If e.Data IsNot Nothing AndAlso Not String.IsNullOrEmpty(e.Data) Then
             If e.Data.Contains("esptool") Then
                 Invoke(New MethodHandler(Sub() Toast("Press and hold boot button.", Color.Black, "Cancel", 15)))
@@ -249,7 +249,7 @@ Public Class FormMain
         Invoke(New MethodHandler(Sub() ProgressDownload.Value = usrPercent))
     End Sub
 
-    Private Sub Proceso_ErrorDataReceived(sender As Object, e As DataReceivedEventArgs)
+    Private Sub ProcOperation_ErrorDataReceived(sender As Object, e As DataReceivedEventArgs)
         If e.Data IsNot Nothing AndAlso Not String.IsNullOrEmpty(e.Data) Then
             operateError = True
         End If
@@ -298,8 +298,8 @@ Public Class FormMain
 
     Private Sub LinkDownload_TextChanged(sender As Object, e As EventArgs)
         Using usrGraphics As Graphics = LinkDownload.CreateGraphics
-            Dim usrLenght As SizeF = usrGraphics.MeasureString(LinkDownload.Text, LinkDownload.Font)
-            LinkDownload.Left = PictureClear.Left - usrLenght.Width
+            Dim usrLength As SizeF = usrGraphics.MeasureString(LinkDownload.Text, LinkDownload.Font)
+            LinkDownload.Left = PictureClear.Left - usrLength.Width
         End Using
     End Sub
 
@@ -362,14 +362,14 @@ Public Class FormMain
 
     Private Sub LinkDownload_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
         If Not e.Button = MouseButtons.Left Then Return
-        If whichProc = WhichProcs.prEsp AndAlso ProcOpration IsNot Nothing Then
-            ProcOpration.Kill()
+        If whichProc = WhichProcs.prEsp AndAlso ProcOperation IsNot Nothing Then
+            ProcOperation.Kill()
             Return
         End If
         If LinkDownload.Text = "Cancel" Then
             Downloader.CancelAsync()
         ElseIf LinkDownload.Text = "Restart" Then
-            RestarApp()
+            RestartApp()
         Else
             If whichDl = WhichDownloads.dlPack Then
                 DownloadFile(DetHost.hdHost & "/" & DetHost.hdPackNameR, IO.Path.Combine(packagePath, DetHost.hdPackNameL))
@@ -385,15 +385,15 @@ Public Class FormMain
     End Sub
 
     Private Sub FormMain_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        If Downloader.IsBusy OrElse ProcOpration IsNot Nothing Then
+        If Downloader.IsBusy OrElse ProcOperation IsNot Nothing Then
             Dim toClose As String = IIf(Downloader.IsBusy, "downloading", "operating")
             If MsgBox(String.Format("The program is {0}.{1}Should it be closed?", toClose, vbNewLine), vbCritical + vbYesNo + vbDefaultButton2 + vbQuestion) = vbNo Then
                 e.Cancel = True
             Else
                 If Downloader.IsBusy Then
                     Downloader.CancelAsync()
-                ElseIf ProcOpration IsNot Nothing Then
-                    ProcOpration.Kill()
+                ElseIf ProcOperation IsNot Nothing Then
+                    ProcOperation.Kill()
                 End If
             End If
         End If
@@ -422,18 +422,18 @@ Public Class FormMain
         GetSerialPortNames(ComboPorts)
     End Sub
 
-    Private Async Sub MenuPackage_ClickAsync(sender As Object, e As EventArgs) Handles MenuPackage.Click
+    Private Async Sub MenuPackage_Click(sender As Object, e As EventArgs) Handles MenuPackage.Click
         whichDl = WhichDownloads.dlPack
-        Await DpwnloadByMenus()
+        Await DownloadByMenus()
     End Sub
 
     Private Async Sub MenuUpdate_Click(sender As Object, e As EventArgs) Handles MenuUpdate.Click
         whichDl = WhichDownloads.dlApp
-        Await DpwnloadByMenus()
+        Await DownloadByMenus()
     End Sub
 
 
-    Private Async Function DpwnloadByMenus() As Task
+    Private Async Function DownloadByMenus() As Task
         SetDefaultColors()
         If restartRequired Then
             Toast("The program must be restarted.", Color.DarkRed, "Restart", 15)

@@ -54,7 +54,7 @@ Module ModuleMain
     Public Const versionDate As String = "2022-05-10"
     Private Const versionApp As Integer = 1
     Public Const versionFileName As String = "verinfo.xml"
-    Public Const noftifAutoClear As Integer = 15
+    Public Const notifAutoClear As Integer = 15
 
     Public Sub CheckPack()
 
@@ -89,7 +89,7 @@ Module ModuleMain
         FormMain.ProgressDownload.Enabled = True
         FormMain.ProgressDownload.Visible = True
 
-        FormMain.Toast("Downloading...", System.Drawing.Color.Black, "Cancel", noftifAutoClear)
+        FormMain.Toast("Downloading...", System.Drawing.Color.Black, "Cancel", notifAutoClear)
         whichProc = WhichProcs.prDownload
 
         Try : IO.File.Delete(fileName) : Catch : End Try
@@ -109,7 +109,7 @@ Module ModuleMain
 
         Dim toast = CStr(IIf(whichDl = WhichDownloads.dlPack, "Package", "Application"))
 
-        FormMain.Toast($"{toast} download failed.", System.Drawing.Color.DarkRed, "Retry", noftifAutoClear)
+        FormMain.Toast($"{toast} download failed.", System.Drawing.Color.DarkRed, "Retry", notifAutoClear)
         EnableControls(True)
 
     End Sub
@@ -123,7 +123,7 @@ Module ModuleMain
 
     End Sub
 
-    Public Sub RestarApp()
+    Public Sub RestartApp()
 
         FormMain.Close()
         Task.Delay(100).Wait()
@@ -153,7 +153,7 @@ Module ModuleMain
 
     Public Async Function GetHostData(Optional autoCheck As Boolean = False) As Task(Of Boolean)
 
-        If Not autoCheck Then FormMain.Toast("Connecting to server...", System.Drawing.Color.Black, Nothing, noftifAutoClear)
+        If Not autoCheck Then FormMain.Toast("Connecting to server...", System.Drawing.Color.Black, Nothing, notifAutoClear)
 
         Try
             Dim strXML As String = Await DownloadStream($"{hostAddress}/{confFile}")
@@ -178,7 +178,7 @@ Module ModuleMain
             DetHost.hdAppNameL = DetHost.hdAppNameR.Substring(index, DetHost.hdAppNameR.Length - index)
 
         Catch
-            If Not autoCheck Then FormMain.Toast("Cannot connect to server.", System.Drawing.Color.DarkRed, Nothing, noftifAutoClear)
+            If Not autoCheck Then FormMain.Toast("Cannot connect to server.", System.Drawing.Color.DarkRed, Nothing, notifAutoClear)
             Return False
 
         End Try
@@ -213,7 +213,7 @@ Module ModuleMain
                 If DetLocal.vNewAppAvailable Then
                     whichDl = WhichDownloads.dlApp
 
-                    FormMain.Toast("First update the program.", System.Drawing.Color.DarkCyan, "Update", noftifAutoClear)
+                    FormMain.Toast("First update the program.", System.Drawing.Color.DarkCyan, "Update", notifAutoClear)
                 Else
                     DownloadFile($"{DetHost.hdHost}/{DetHost.hdPackNameR}", IO.Path.Combine(packagePath, DetHost.hdPackNameL))
 
@@ -221,12 +221,12 @@ Module ModuleMain
             Else
 
                 If Not autoCheck AndAlso whichDl = WhichDownloads.dlApp AndAlso Not DetLocal.vNewAppAvailable Then
-                    FormMain.Toast("No new version available.", System.Drawing.Color.DarkCyan, Nothing, noftifAutoClear)
+                    FormMain.Toast("No new version available.", System.Drawing.Color.DarkCyan, Nothing, notifAutoClear)
                 Else
                     If DetLocal.vNewAppAvailable Then
                         whichDl = WhichDownloads.dlApp
 
-                        FormMain.Toast("New version is available.", System.Drawing.Color.Black, "Update", noftifAutoClear)
+                        FormMain.Toast("New version is available.", System.Drawing.Color.Black, "Update", notifAutoClear)
                     Else
                         If DetLocal.vNewPackAvailable Then
                             whichDl = WhichDownloads.dlPack
