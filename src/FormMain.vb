@@ -115,22 +115,22 @@ Public Class FormMain
         If whichOperate = WhichOperations.opErase Then
             startInfo.Arguments = String.Format("--port {0} erase_flash", ComboPorts.Text)
         Else
-            Dim sloder1 As String
-            Dim sloder2 As String
-            Dim sloder3 As String
-            Dim sloder4 As String
+            Dim bootAppFile As String
+            Dim bootloaderFile As String
+            Dim applicationFile As String
+            Dim partitionsFile As String
             If RadioReader.Checked Then
-                sloder1 = "tb1"
-                sloder2 = "tb2"
-                sloder3 = "tb3"
-                sloder4 = "tb4"
+                bootAppFile = "tb1"
+                bootloaderFile = "tb2"
+                applicationFile = "tb3"
+                partitionsFile = "tb4"
             Else
-                sloder1 = "vb1"
-                sloder2 = "vb2"
-                sloder3 = "vb3"
-                sloder4 = "vb4"
+                bootAppFile = "vb1"
+                bootloaderFile = "vb2"
+                applicationFile = "vb3"
+                partitionsFile = "vb4"
             End If
-            startInfo.Arguments = String.Format("--chip esp32 --port {0} --baud 921600 --before default_reset --after hard_reset write_flash -z --flash_mode dio --flash_freq 80m --flash_size detect 0xe000 {1}.epg 0x1000 {2}.epg 0x10000 {3}.epg 0x8000 {4}.epg", ComboPorts.Text, sloder1, sloder2, sloder3, sloder4)
+            startInfo.Arguments = String.Format("--chip esp32 --port {0} --baud 921600 --before default_reset --after hard_reset write_flash -z --flash_mode dio --flash_freq 80m --flash_size detect 0xe000 {1}.epg 0x1000 {2}.epg 0x10000 {3}.epg 0x8000 {4}.epg", ComboPorts.Text, bootAppFile, bootloaderFile, applicationFile, partitionsFile)
         End If
         With startInfo
             .RedirectStandardOutput = True
