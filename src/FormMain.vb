@@ -21,7 +21,7 @@ Public Class FormMain
             Try
                 IO.File.Delete(IO.Path.Combine(applicationPath, applicationExeName) & "_")
                 Dim vers As String = Reflection.Assembly.GetExecutingAssembly.GetName.Version.ToString
-                Toast("The program was updated to version " & vers, Color.DarkGreen, , 15)
+                Toast("The program was updated to version " & vers, Color.DarkGreen, , notifAutoClear)
             Catch
             End Try
         End If
@@ -32,7 +32,7 @@ Public Class FormMain
         CheckUpdates(True)
     End Sub
 
-    Public Sub Toast(msg As String, col As Color, Optional lnkMsg As String = Nothing, Optional autoClear As Integer = 15)
+    Public Sub Toast(msg As String, col As Color, Optional lnkMsg As String = Nothing, Optional autoClear As Integer = notifAutoClear)
         With LinkDownload
             .Text = lnkMsg
             .Visible = True
@@ -84,11 +84,11 @@ Public Class FormMain
 
     Private Sub EspWrite()
         If ComboPorts.Text = Nothing Then
-            Toast("Select a port", Color.DarkRed, , 15)
+            Toast("Select a port", Color.DarkRed, , notifAutoClear)
             Return
         End If
         If whichOperate = WhichOperations.opUpload AndAlso Not (RadioReader.Checked Or RadioVCard.Checked) Then
-            Toast("Select firmware type", Color.DarkRed, , 15)
+            Toast("Select firmware type", Color.DarkRed, , notifAutoClear)
             Return
         End If
         Using testPort As New IO.Ports.SerialPort(ComboPorts.Text)
@@ -96,7 +96,7 @@ Public Class FormMain
                 testPort.Open()
                 testPort.Close()
             Catch ex As Exception
-                Toast(ex.Message, Color.DarkRed, , 15)
+                Toast(ex.Message, Color.DarkRed, , notifAutoClear)
                 Return
             End Try
         End Using
@@ -105,7 +105,7 @@ Public Class FormMain
         startProgress = False
         whichProc = WhichProcs.prEsp
         EnableControls(False)
-        Toast("Starting...", Color.Black, "Cancel", 15)
+        Toast("Starting...", Color.Black, "Cancel", notifAutoClear)
         ProcOperation = New Process
         AddHandler ProcOperation.OutputDataReceived, AddressOf ProcOperation_OutputDataReceived
         AddHandler ProcOperation.ErrorDataReceived, AddressOf ProcOperation_ErrorDataReceived
@@ -195,7 +195,7 @@ Public Class FormMain
             usrMsg &= ": error"
         End If
         Invoke(New MethodHandler(Sub()
-                                     Toast(usrMsg, usrColor, , 15)
+                                     Toast(usrMsg, usrColor, , notifAutoClear)
                                      EnableControls(True)
                                  End Sub))
         ProcOperation.Close()
@@ -211,14 +211,14 @@ Public Class FormMain
     Private Sub ProcOperation_OutputDataReceived(sender As Object, e As DataReceivedEventArgs)
         If e.Data IsNot Nothing AndAlso Not String.IsNullOrEmpty(e.Data) Then
             If e.Data.Contains("esptool") Then
-                Invoke(New MethodHandler(Sub() Toast("Press and hold boot button.", Color.Black, "Cancel", 15)))
+                Invoke(New MethodHandler(Sub() Toast("Press and hold boot button.", Color.Black, "Cancel", notifAutoClear)))
                 Exit Sub
             End If
             If e.Data.Contains("Connecting") Then
                 Dim usrMsg As String = IIf(whichOperate = WhichOperations.opErase, "Erasing", "Writing")
                 usrMsg &= ", wait..."
                 Invoke(New MethodHandler(Sub()
-                                             Toast(usrMsg, Color.Black, , 15)
+                                             Toast(usrMsg, Color.Black, , notifAutoClear)
                                              If whichOperate = WhichOperations.opErase Then
                                                  ProgressDownload.Style = ProgressBarStyle.Marquee
                                              End If
@@ -343,12 +343,12 @@ Public Class FormMain
                 Catch
                 End Try
             End If
-            Toast("Unpaking error", Color.DarkRed, , 15)
+            Toast("Unpaking error", Color.DarkRed, , notifAutoClear)
         ElseIf whichDl = WhichDownloads.dlPack Then
             SetDefaultColors()
-            Toast("Package download completed.", Color.DarkGreen, , 15)
+            Toast("Package download completed.", Color.DarkGreen, , notifAutoClear)
         Else
-            Toast("Application download completed.", Color.DarkGreen, "Restart", 15)
+            Toast("Application download completed.", Color.DarkGreen, "Restart", notifAutoClear)
             restartRequired = True
         End If
         EnableControls(True)
@@ -405,7 +405,7 @@ Public Class FormMain
 
     Private Sub MenuAbout_Click(sender As Object, e As EventArgs) Handles MenuAbout.Click
         Dim versInfo As Reflection.AssemblyName = Reflection.Assembly.GetExecutingAssembly.GetName
-        Dim vers As String = versInfo.Name & vbTab & versInfo.Version.ToString & vbTab & "2022-05-10" & vbNewLine & DetHost.hdWebsite
+        Dim vers As String = versInfo.Name & vbTab & versInfo.Version.ToString & vbTab & versionDate & vbNewLine & DetHost.hdWebsite
         Toast(vers, Color.DarkBlue, , 20)
     End Sub
 
@@ -436,7 +436,7 @@ Public Class FormMain
     Private Async Function DownloadByMenus() As Task
         SetDefaultColors()
         If restartRequired Then
-            Toast("The program must be restarted.", Color.DarkRed, "Restart", 15)
+            Toast("The program must be restarted.", Color.DarkRed, "Restart", notifAutoClear)
             Return
         End If
         Dim updateCheck As Boolean = Await GetHostData(False)
